@@ -1,5 +1,3 @@
-Imports POSMySQL.POSControl
-
 Namespace ClsWebInventory
     Public Class Shop_Data
         Public ProductLevelID As Integer

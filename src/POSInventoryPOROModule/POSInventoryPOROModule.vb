@@ -1,5 +1,3 @@
-Imports POSMySQL.POSControl
-
 Namespace POSInventoryPOROModule
     Public Class ListInventory_Data
         Public InventoryID As Integer
@@ -48,16 +46,11 @@ Namespace POSInventoryPOROModule
 
         Private ReadOnly db As CDBUtil
         Private ReadOnly cnn As MySqlConnection
-        Private ReadOnly staffID As Integer
-        Private ReadOnly invID As Integer
-        Private ReadOnly langID As Integer
 
+        'Each search names its own inventory; staffID, invID and langID are not needed here
         Public Sub New(ByVal db As CDBUtil, ByVal cnn As MySqlConnection, ByVal staffID As Integer, ByVal invID As Integer, ByVal langID As Integer)
             Me.db = db
             Me.cnn = cnn
-            Me.staffID = staffID
-            Me.invID = invID
-            Me.langID = langID
         End Sub
 
         Public Function ListInventoryName(ByVal staffRoleID As Integer, ByVal documentTypeID As Integer, ByRef list As List(Of ListInventory_Data), ByRef msg As String) As Boolean

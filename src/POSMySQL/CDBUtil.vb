@@ -1,5 +1,3 @@
-Imports System.Web.Configuration
-
 Namespace POSMySQL.POSControl
     'Opens the connections of the page from the database settings of Web.config
     Public Class CDBUtil

@@ -1,5 +1,3 @@
-Imports System.Xml
-
 Namespace pRoMiSeLanguage
     Public Class Language_Data
         Public Lang As String
