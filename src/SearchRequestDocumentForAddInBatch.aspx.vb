@@ -67,6 +67,7 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
             headHQOrBranch = Request.QueryString("headHQOrBranch")
         End If
         requestFormID = Request.QueryString("requestFormID")
+        If requestFormID Like "*[!0-9A-Za-z_]*" Then requestFormID = CStr(0)
         If Not Request.QueryString("LangID") Is Nothing Then langID = CInt(Request.QueryString("LangID"))
         If Not Request.QueryString("StaffID") Is Nothing Then staffID = CInt(Request.QueryString("StaffID"))
         If Not Request.QueryString("StaffRoleID") Is Nothing Then staffRoleID = CInt(Request.QueryString("StaffRoleID"))
@@ -244,7 +245,7 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
             lh2 = ListLangData(1).Lang 'ส่งของ
             lh3 = ListLangData(2).Lang 'ร้าน
             lh4 = ListLangData(3).Lang 'ว/ด/ป ที่ทำเอกสาร
-            If Not Request.QueryString("Action") Is Nothing Or Request.QueryString("Action") = ActionForm.LoadForCreateDocument Then
+            If Not Request.QueryString("Action") Is Nothing AndAlso Request.QueryString("Action") = ActionForm.LoadForCreateDocument Then
                 lh5 = ListLangData(6).Lang 'เอกสารเกินกำหนดวันที่ต้องการหรือไม่
             Else
                 lh5 = ListLangData(4).Lang 'สถานะ
@@ -364,32 +365,32 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
                 If Request.QueryString("Action") IsNot Nothing Then
                     If Request.QueryString("Action") = ActionForm.SearchRequestForAddtoBatch Then
                         Htmlstr.Append("<td style=""text-align:center;""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objData(i).DocumentID & "-" & objData(i).DocumentShopID & """></td>")
-                        Htmlstr.Append("<td> " & objData(i).DocumentNumber & " </td>")
+                        Htmlstr.Append("<td> " & HttpUtility.HtmlEncode(objData(i).DocumentNumber) & " </td>")
                     Else
-                        Htmlstr.Append("<td><a href=""#"" onclick=""javascript:window.parent.opener.document.location.href='" & ScriptUrlAttribute(strParam & "&DocumentID=" & objData(i).DocumentID & "&DocumentShopID=" & objData(i).DocumentShopID & "&OldDocumentID=" & Request.QueryString("DocumentID") & "&OldDocumentShopID=" & Request.QueryString("DocumentShopID") & "&DocumentStatus=" & objData(i).DocumentStatus & "&RefDocumentShopID=" & objData(i).DocumentInventoryID & "&invID=" & objData(i).DocumentToInventoryID) & "';window.close();"">" & objData(i).DocumentNumber & "</a></td>")
+                        Htmlstr.Append("<td><a href=""#"" onclick=""javascript:window.parent.opener.document.location.href='" & ScriptUrlAttribute(strParam & "&DocumentID=" & objData(i).DocumentID & "&DocumentShopID=" & objData(i).DocumentShopID & "&OldDocumentID=" & Request.QueryString("DocumentID") & "&OldDocumentShopID=" & Request.QueryString("DocumentShopID") & "&DocumentStatus=" & objData(i).DocumentStatus & "&RefDocumentShopID=" & objData(i).DocumentInventoryID & "&invID=" & objData(i).DocumentToInventoryID) & "';window.close();"">" & HttpUtility.HtmlEncode(objData(i).DocumentNumber) & "</a></td>")
                     End If
                 Else
-                    Htmlstr.Append("<td><a href=""#"" onclick=""javascript:window.parent.opener.document.location.href='" & ScriptUrlAttribute(strParam & "&DocumentID=" & objData(i).DocumentID & "&DocumentShopID=" & objData(i).DocumentShopID & "&OldDocumentID=" & Request.QueryString("DocumentID") & "&OldDocumentShopID=" & Request.QueryString("DocumentShopID") & "&DocumentStatus=" & objData(i).DocumentStatus & "&RefDocumentShopID=" & objData(i).DocumentInventoryID & "&invID=" & objData(i).DocumentToInventoryID) & "';window.close();"">" & objData(i).DocumentNumber & "</a></td>")
+                    Htmlstr.Append("<td><a href=""#"" onclick=""javascript:window.parent.opener.document.location.href='" & ScriptUrlAttribute(strParam & "&DocumentID=" & objData(i).DocumentID & "&DocumentShopID=" & objData(i).DocumentShopID & "&OldDocumentID=" & Request.QueryString("DocumentID") & "&OldDocumentShopID=" & Request.QueryString("DocumentShopID") & "&DocumentStatus=" & objData(i).DocumentStatus & "&RefDocumentShopID=" & objData(i).DocumentInventoryID & "&invID=" & objData(i).DocumentToInventoryID) & "';window.close();"">" & HttpUtility.HtmlEncode(objData(i).DocumentNumber) & "</a></td>")
 
                 End If
                 If Request.QueryString("Action") = ActionForm.SearchRecieveFromTranferDocument Then
                     'case recieve need ref number
-                    Htmlstr.Append("<td>" & objData(i).DocumentRefNumber & "</td>")
+                    Htmlstr.Append("<td>" & HttpUtility.HtmlEncode(objData(i).DocumentRefNumber) & "</td>")
                 End If
                 Htmlstr.Append("<td>" & objData(i).DocumentDate & "</td>") ' date create document
                 Htmlstr.Append("<td>" & objData(i).DueDate & "</td>") ' due date
 
                 If Request.QueryString("Action") = ActionForm.LoadForCreateDocument Or Request.QueryString("Action") = ActionForm.SearchRequestForAddtoBatch Then
                     Htmlstr.Append("<td>" & ShowStatusName(objData(i).DocumentStatus, ActionSearchForm.SearchDocumentForCreateROPO) & "</td>")
-                    Htmlstr.Append("<td>" & objData(i).DocumentInvetoryName & "</td>")
+                    Htmlstr.Append("<td>" & HttpUtility.HtmlEncode(objData(i).DocumentInvetoryName) & "</td>")
                 ElseIf Request.QueryString("Action") = ActionForm.SearchTranferDocumentForCreateDocument Then
                     Htmlstr.Append("<td>" & ShowStatusName(objData(i).DocumentStatus, ActionSearchForm.SearchDocumentForCreateROPO) & "</td>")
-                    Htmlstr.Append("<td>" & objData(i).DocumentInvetoryName & "</td>")
+                    Htmlstr.Append("<td>" & HttpUtility.HtmlEncode(objData(i).DocumentInvetoryName) & "</td>")
                 Else
                     Htmlstr.Append("<td>" & ShowStatusName(objData(i).DocumentStatus, ActionSearchForm.SearchDocumentNormal) & "</td>")
-                    Htmlstr.Append("<td>" & objData(i).DocumentToInventoryName & "</td>")
+                    Htmlstr.Append("<td>" & HttpUtility.HtmlEncode(objData(i).DocumentToInventoryName) & "</td>")
                 End If
-                Htmlstr.Append("<td>" & objData(i).DocumentNote & "</td>")
+                Htmlstr.Append("<td>" & HttpUtility.HtmlEncode(objData(i).DocumentNote) & "</td>")
 
                 Htmlstr.Append("</tr>")
 
@@ -505,13 +506,13 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
 
                 Htmlstr.Append("<td style=""text-align:center;"">" & i + 1 & "</td>")
 
-                Htmlstr.Append("<td><a href=""#"" onclick=""avascript:window.parent.opener.document.location.href='" & ScriptUrlAttribute(strParam & "&DocumentID=" & objData(i).DocumentBatchID & "&DocumentShopID=" & objData(i).DocumentShopID & "&OldDocumentID=" & Request.QueryString("DocumentID") & "&OldDocumentShopID=" & Request.QueryString("DocumentShopID") & "&DocumentStatus=" & objData(i).BatchStatus & "&RefDocumentShopID=" & objData(i).DocumentRefShopID) & "';window.close();"">" & objData(i).BatchNumber & "</a></td>")
+                Htmlstr.Append("<td><a href=""#"" onclick=""avascript:window.parent.opener.document.location.href='" & ScriptUrlAttribute(strParam & "&DocumentID=" & objData(i).DocumentBatchID & "&DocumentShopID=" & objData(i).DocumentShopID & "&OldDocumentID=" & Request.QueryString("DocumentID") & "&OldDocumentShopID=" & Request.QueryString("DocumentShopID") & "&DocumentStatus=" & objData(i).BatchStatus & "&RefDocumentShopID=" & objData(i).DocumentRefShopID) & "';window.close();"">" & HttpUtility.HtmlEncode(objData(i).BatchNumber) & "</a></td>")
 
                 Htmlstr.Append("<td>" & objData(i).BatchDate & "</td>") ' date create document
 
                 Htmlstr.Append("<td>" & ShowStatusName(objData(i).BatchStatus, ActionSearchForm.SearchDocumentNormal) & "</td>")
 
-                Htmlstr.Append("<td>" & objData(i).BatchNote & "</td>")
+                Htmlstr.Append("<td>" & HttpUtility.HtmlEncode(objData(i).BatchNote) & "</td>")
 
                 Htmlstr.Append("</tr>")
 
@@ -628,14 +629,14 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
                 Htmlstr.Append("<td style=""text-align:center;"">" & i + 1 & "</td>")
                 Htmlstr.Append("<td style=""text-align:center;""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & objData(i).DocumentBatchID & "-" & objData(i).DocumentShopID & """></td>")
 
-                Htmlstr.Append("<td>" & objData(i).BatchNumber & "</a></td>")
+                Htmlstr.Append("<td>" & HttpUtility.HtmlEncode(objData(i).BatchNumber) & "</a></td>")
 
                 Htmlstr.Append("<td>" & objData(i).BatchDate & "</td>") ' date create document
 
 
                 Htmlstr.Append("<td>" & ShowStatusName(objData(i).BatchStatus, ActionSearchForm.SearchDocumentNormal) & "</td>")
 
-                Htmlstr.Append("<td>" & objData(i).BatchNote & "</td>")
+                Htmlstr.Append("<td>" & HttpUtility.HtmlEncode(objData(i).BatchNote) & "</td>")
 
                 Htmlstr.Append("</tr>")
 
@@ -1025,6 +1026,7 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
 
                 SearchDocument(documentTypeID, CInt(ddlDocumentStatus.SelectedValue), CInt(ddlInv.SelectedValue), CInt(ddlToInv.SelectedValue), dtE, dtT)
             Catch ex As Exception
+                msgResponse.Text = ex.Message
 
             End Try
         End If

@@ -23,6 +23,9 @@ Public Class PageTests
         Dim location As String = response.Headers.Location.ToString()
         Assert.Contains("RequestDocument.aspx?Action=1&", location)
         Assert.EndsWith("&DocumentID=7&DocumentShopID=100", location)
+        'a form named by a full address is not followed off the site
+        q = q.Replace("requestFormID=RequestDocument", "requestFormID=http://other.example/RequestDocument")
+        Assert.DoesNotContain("other.example", PostBack(q, Html(GetPage(q)), "btnBack").Headers.Location.ToString())
     End Sub
 
     <Fact>

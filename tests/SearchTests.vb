@@ -13,9 +13,11 @@ Public Class SearchTests
         Document(4, 200, 3, "S4", 2, 200, 201, Today)
         Document(5, 200, 3, "S5", 1, 200, 202, Today)
         Document(6, 200, 1, "S6", 1, 200, 201, Today)
+        Exec("UPDATE document SET DocumentNote = 'Fragile <glass>' WHERE DocumentID = 1 AND ShopID = 200")
         Dim q As String = Query(200, "documentTypeID=3")
         Dim page = Html(GetPage(q))
         AssertShows(page, {"S1", "S2"}, {"S3", "S4", "S5", "S6"})
+        Assert.Contains("Fragile &lt;glass&gt;", page)
         AssertShows(Html(PostBack(q, page, "btnSearchDocument", "ddlDocumentStatus", "-1")), {"S1", "S2", "S4"}, {"S3", "S5", "S6"})
         AssertShows(Html(PostBack(q, page, "btnSearchDocument", "ddlToInv", "202")), {"S5"}, {"S1", "S2", "S4"})
     End Sub
@@ -51,9 +53,13 @@ Public Class SearchTests
         Batch(3, 230, 11, "B63", 2, 230, Today)
         Batch(4, 230, 11, "B64", 1, 231, Today)
         Batch(5, 230, 12, "B65", 1, 230, Today)
-        AssertShows(Html(GetPage(Query(230, "Action=6&documentTypeID=11"))), {"B61", "B62"}, {"B63", "B64", "B65"})
-        Dim page = Html(GetPage(Query(230, "Action=10&documentTypeID=11")))
+        Exec("UPDATE documentbatch SET BatchNote = 'Fragile <glass>' WHERE BatchID = 1 AND ShopID = 230")
+        Dim page = Html(GetPage(Query(230, "Action=6&documentTypeID=11")))
         AssertShows(page, {"B61", "B62"}, {"B63", "B64", "B65"})
+        Assert.Contains("Fragile &lt;glass&gt;", page)
+        page = Html(GetPage(Query(230, "Action=10&documentTypeID=11")))
+        AssertShows(page, {"B61", "B62"}, {"B63", "B64", "B65"})
+        Assert.Contains("Fragile &lt;glass&gt;", page)
         Assert.Contains("value=""2-230""", page)
     End Sub
 
