@@ -1,4 +1,4 @@
-'Issue 5: checked request documents go into a batch, checked batches go to print
+'Checked request documents go into a batch, checked batches go to print
 Public Class BatchTests
     Private Const Query As String = "InvenID=320&requestFormID=RequestDocument&documentTypeID=11&Action=5&DocumentShopID=320&DocumentID="
 

@@ -1,4 +1,4 @@
-'Issue 3: labels from the language file, the status, year and month lists
+'Labels from the language file, the status, year and month lists
 Public Class ListTests
     <Fact>
     Public Sub ThaiTextsShowForLangID1()

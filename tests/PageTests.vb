@@ -1,4 +1,4 @@
-'Issue 2: the page opens, Back and Close send the opener's form back
+'The page opens, Back and Close send the opener's form back
 Public Class PageTests
     Private Const PageQuery As String = "InvenID=100&documentTypeID=1&requestFormID=RequestDocument&DocumentID=7&DocumentShopID=100"
 

@@ -1,4 +1,4 @@
-'Issue 4: each Action's search, the rules they share, paging, the to-inventory list and head-office mode
+'Each Action's search, the rules they share, paging, the to-inventory list and head-office mode
 Public Class SearchTests
     Private Shared Function Query(n As Integer, rest As String) As String
         Return "InvenID=" & n & "&requestFormID=RequestDocument&" & rest
