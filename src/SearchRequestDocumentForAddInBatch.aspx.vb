@@ -30,7 +30,7 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
     Dim staffRoleID As Integer = 2 'staffRoleID
     Dim documentID As Integer = 0
     Dim documentShopID As Integer = 0
-    Dim requestFormID As String = CStr(0)
+    Dim requestFormID As String = "0"
     Dim documentTypeID As Integer = 0
     Dim RequestDocumentTypeID As Integer = 0 'doc request type that you want to search
     Dim TranferDocumentTypeID As Integer = 0 'doc tranfer type that you want to search
@@ -67,7 +67,7 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
             headHQOrBranch = Request.QueryString("headHQOrBranch")
         End If
         requestFormID = Request.QueryString("requestFormID")
-        If requestFormID Like "*[!0-9A-Za-z_]*" Then requestFormID = CStr(0)
+        If requestFormID Like "*[!0-9A-Za-z_]*" Then requestFormID = "0"
         If Not Request.QueryString("LangID") Is Nothing Then langID = CInt(Request.QueryString("LangID"))
         If Not Request.QueryString("StaffID") Is Nothing Then staffID = CInt(Request.QueryString("StaffID"))
         If Not Request.QueryString("StaffRoleID") Is Nothing Then staffRoleID = CInt(Request.QueryString("StaffRoleID"))
@@ -105,13 +105,12 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
         docData = New Document_Data
         docBatchData = New RequestAndPrepareBatch_Data
         If Request.QueryString("RequestFormID") = "PackingManagement" Then
-            hddCloseBrowser.Value = "'" & HttpUtility.JavaScriptStringEncode(requestFormID & ".aspx?Action=2" & "&DocumentID=" & Request.QueryString("DocumentID") & "&DocumentShopID=" & Request.QueryString("DocumentShopID") & "&OldDocumentID=" & Request.QueryString("DocumentID") & "&OldDocumentShopID=" & Request.QueryString("DocumentShopID") & pms_url) & "';window.close();"
+            hddCloseBrowser.Value = "'" & HttpUtility.JavaScriptStringEncode(requestFormID & ".aspx?Action=" & ActionForm.LoadNewDocument & "&DocumentID=" & Request.QueryString("DocumentID") & "&DocumentShopID=" & Request.QueryString("DocumentShopID") & "&OldDocumentID=" & Request.QueryString("DocumentID") & "&OldDocumentShopID=" & Request.QueryString("DocumentShopID") & pms_url) & "';window.close();"
         Else
             hddCloseBrowser.Value = ""
         End If
         If requestFormID = "RequestDocument" And headHQOrBranch = 1 Then
-            Dim dtIP As List(Of IPConnection_Data) = New List(Of IPConnection_Data)
-            dtIP = Shops.GetIPConnection(objDB, objCnn, 1, pv_Msg)
+            Dim dtIP As List(Of IPConnection_Data) = Shops.GetIPConnection(objDB, objCnn, 1, pv_Msg)
             DBName = dtIP(0).DatabaseName
             IPServer = dtIP(0).IPConnection
             If Not DBName = "" And Not IPServer = "" Then
@@ -180,7 +179,6 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
             End If
 
             '**********************************Search Document*******************************
-            Dim CriteriaParam(2) As String
             If RdoDocs_DdlYear.SelectedValue > -1 And RdoDocs_DdlMonth.SelectedValue > -1 And RdoDocs_DdlDay.SelectedValue > -1 And RdoDoce_DdlYear.SelectedValue > -1 And RdoDoce_DdlMonth.SelectedValue > -1 And RdoDoce_DdlDay.SelectedValue > -1 Then
                 Dim dtE As Date = New Date(CInt(RdoDocs_DdlYear.SelectedValue), CInt(RdoDocs_DdlMonth.SelectedValue), CInt(RdoDocs_DdlDay.SelectedValue))
                 Dim dtT As Date = New Date(CInt(RdoDoce_DdlYear.SelectedValue), CInt(RdoDoce_DdlMonth.SelectedValue), CInt(RdoDoce_DdlDay.SelectedValue))
@@ -193,7 +191,6 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
 
         If Request.Form("ddlDisplay") IsNot Nothing Then
             If (IsNumeric(Request.Form("ddlDisplay"))) Then
-                Dim CriteriaParam(2) As String
                 If RdoDocs_DdlYear.SelectedValue > -1 And RdoDocs_DdlMonth.SelectedValue > -1 And RdoDocs_DdlDay.SelectedValue > -1 And RdoDoce_DdlYear.SelectedValue > -1 And RdoDoce_DdlMonth.SelectedValue > -1 And RdoDoce_DdlDay.SelectedValue > -1 Then
                     Dim dtE As Date = New Date(CInt(RdoDocs_DdlYear.SelectedValue), CInt(RdoDocs_DdlMonth.SelectedValue), CInt(RdoDocs_DdlDay.SelectedValue))
                     Dim dtT As Date = New Date(CInt(RdoDoce_DdlYear.SelectedValue), CInt(RdoDoce_DdlMonth.SelectedValue), CInt(RdoDoce_DdlDay.SelectedValue))
@@ -206,7 +203,6 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
     End Sub
     Sub SetLanguage()
         Try
-            Dim i As Integer = 0
             Dim LangFile As String = "Language02.xml"
             Dim LangPath As String = Request.PhysicalApplicationPath
 
@@ -789,7 +785,6 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
     Public Sub ShopInfo(ByVal selShop As Integer)
         Dim ListInv As New List(Of ListInventory_Data)
         Dim DT As New List(Of Shop_Data)
-        ListInv = New List(Of ListInventory_Data)
         Dim msg As String = ""
         objInv.ListInventoryName(staffRoleID, documentTypeID, ListInv, msg)
         If ListInv.Count > 0 Then
@@ -820,7 +815,6 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
     Public Sub ToShopInfo(ByVal selShop As Integer, ByVal fromInvID As Integer)
         Dim ListInv As New List(Of ListInventory_Data)
         Dim DT As New List(Of Shop_Data)
-        ListInv = New List(Of ListInventory_Data)
         Dim msg As String = ""
         objInv.ListInventoryViewForSelectInventory(ddlInv.SelectedValue, documentTypeID, ListInv, msg)
         If ListInv.Count > 0 Then
@@ -1016,8 +1010,6 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
     End Sub
 
     Protected Sub btnSearchDocument_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnSearchDocument.ServerClick
-        Dim CriteriaParam(2) As String
-
         If RdoDocs_DdlYear.SelectedValue > -1 And RdoDocs_DdlMonth.SelectedValue > -1 And RdoDocs_DdlDay.SelectedValue > -1 And RdoDoce_DdlYear.SelectedValue > -1 And RdoDoce_DdlMonth.SelectedValue > -1 And RdoDoce_DdlDay.SelectedValue > -1 Then
 
             Try
