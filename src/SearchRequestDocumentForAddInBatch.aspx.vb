@@ -253,35 +253,27 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
         End Try
     End Sub
     Public Sub ShowReport(ByVal objData As List(Of SearchDocumentResult_Data))
-        Dim pageSize As Integer
-        Dim percentDisplayPerPage As Double
+        Dim pageNumber As Integer
+        Dim rowsPerPage As Integer
         Dim strParam As String = ""
         Dim i As Integer
         Dim j As Integer
-
-        Dim strParamPage As String = ""
 
         Dim pageTotal As Double = 0
         Dim dataTotal As Double = 0
         Dim startdata As Integer = 0
         Dim enddata As Integer = 0
 
-        If Request.QueryString("page") = Nothing Then
-            strParamPage = "&selStartDay=" & RdoDocs_DdlDay.SelectedValue & "&selStartMonth=" & RdoDocs_DdlMonth.SelectedValue & "&selStartYear=" & RdoDocs_DdlYear.SelectedValue & "&selEndDay=" & RdoDoce_DdlDay.SelectedValue & "&selEndMonth=" & RdoDoce_DdlMonth.SelectedValue & "&selEndYear=" & RdoDoce_DdlYear.SelectedValue & "&selShopID=" & ddlInv.SelectedValue & "&selDocumentStatus=" & ddlDocumentStatus.SelectedValue
-        Else
-            strParamPage = "&selStartDay=" & Request.QueryString("selStartDay") & "&selStartMonth=" & Request.QueryString("selStartMonth") & "&selStartYear=" & Request.QueryString("selStartYear") & "&selEndDay=" & Request.QueryString("selEndDay") & "&selEndMonth=" & Request.QueryString("selEndMonth") & "&selEndYear=" & Request.QueryString("selEndYear") & "&selShopID=" & Request.QueryString("selShopID") & "&selDocumentStatus=" & Request.QueryString("selDocumentStatus")
-        End If
-
         If Request.Form("ddlDisplay") Is Nothing Then
-            pageSize = 1
+            pageNumber = 1
             'using for page next or previous
         ElseIf IsNumeric(Request.Form("ddlDisplay")) Then
-            pageSize = CInt(Request.Form("ddlDisplay"))
+            pageNumber = CInt(Request.Form("ddlDisplay"))
         ElseIf IsNumeric(Request.QueryString("ddlDisplay")) Then
-            pageSize = CInt(Request.QueryString("ddlDisplay"))
+            pageNumber = CInt(Request.QueryString("ddlDisplay"))
         End If
 
-        percentDisplayPerPage = 500
+        rowsPerPage = 500
         dataTotal = 0
         pageTotal = 0
 
@@ -333,18 +325,18 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
         Htmlstr.Append("<tbody>")
         If objData.Count > 0 Then
             dataTotal = objData.Count
-            pageTotal = Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(dataTotal / percentDisplayPerPage)))
-            If pageSize > pageTotal Then
-                pageSize = CInt(pageTotal)
-                startdata = CInt((pageTotal - 1) * Convert.ToInt32(percentDisplayPerPage))
+            pageTotal = Math.Ceiling(dataTotal / rowsPerPage)
+            If pageNumber > pageTotal Then
+                pageNumber = CInt(pageTotal)
+                startdata = CInt((pageTotal - 1) * rowsPerPage)
             Else
-                startdata = CInt((pageSize - 1) * Convert.ToInt32(percentDisplayPerPage))
+                startdata = (pageNumber - 1) * rowsPerPage
             End If
 
-            If pageSize = pageTotal Then
-                enddata = ((dataTotal - 1))
+            If pageNumber = pageTotal Then
+                enddata = dataTotal - 1
             Else
-                enddata = CInt(startdata + (Convert.ToInt32(percentDisplayPerPage) - 1))
+                enddata = startdata + rowsPerPage - 1
             End If
 
             For i = startdata To enddata
@@ -403,7 +395,7 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
         Htmlstr.Append("<span>  Page</span>")
         Htmlstr.Append("<select name=""ddlDisplay"" id=""ddlDisplay"" style=""width:50px;"" onchange=""submit()"">")
         For j = 1 To pageTotal
-            If j = pageSize Then
+            If j = pageNumber Then
                 Htmlstr.Append("<option value=""" & j & """ selected=""selected"">" & j & "</option>")
             Else
                 Htmlstr.Append("<option value=""" & j & """>" & j & "</option>")
@@ -421,35 +413,27 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
     End Sub
 
     Public Sub ShowReport(ByVal objData As List(Of SearchDocumentBatchResult_Data))
-        Dim pageSize As Integer
-        Dim percentDisplayPerPage As Double
+        Dim pageNumber As Integer
+        Dim rowsPerPage As Integer
         Dim strParam As String = ""
         Dim i As Integer
         Dim j As Integer
-
-        Dim strParamPage As String = ""
 
         Dim pageTotal As Double = 0
         Dim dataTotal As Double = 0
         Dim startdata As Integer = 0
         Dim enddata As Integer = 0
 
-        If Request.QueryString("page") = Nothing Then
-            strParamPage = "&selStartDay=" & RdoDocs_DdlDay.SelectedValue & "&selStartMonth=" & RdoDocs_DdlMonth.SelectedValue & "&selStartYear=" & RdoDocs_DdlYear.SelectedValue & "&selEndDay=" & RdoDoce_DdlDay.SelectedValue & "&selEndMonth=" & RdoDoce_DdlMonth.SelectedValue & "&selEndYear=" & RdoDoce_DdlYear.SelectedValue & "&selShopID=" & ddlInv.SelectedValue & "&selDocumentStatus=" & ddlDocumentStatus.SelectedValue
-        Else
-            strParamPage = "&selStartDay=" & Request.QueryString("selStartDay") & "&selStartMonth=" & Request.QueryString("selStartMonth") & "&selStartYear=" & Request.QueryString("selStartYear") & "&selEndDay=" & Request.QueryString("selEndDay") & "&selEndMonth=" & Request.QueryString("selEndMonth") & "&selEndYear=" & Request.QueryString("selEndYear") & "&selShopID=" & Request.QueryString("selShopID") & "&selDocumentStatus=" & Request.QueryString("selDocumentStatus")
-        End If
-
         If Request.Form("ddlDisplay") Is Nothing Then
-            pageSize = 1
+            pageNumber = 1
             'using for page next or previous
         ElseIf IsNumeric(Request.Form("ddlDisplay")) Then
-            pageSize = CInt(Request.Form("ddlDisplay"))
+            pageNumber = CInt(Request.Form("ddlDisplay"))
         ElseIf IsNumeric(Request.QueryString("ddlDisplay")) Then
-            pageSize = CInt(Request.QueryString("ddlDisplay"))
+            pageNumber = CInt(Request.QueryString("ddlDisplay"))
         End If
 
-        percentDisplayPerPage = 500
+        rowsPerPage = 500
         dataTotal = 0
         pageTotal = 0
 
@@ -476,18 +460,18 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
         Htmlstr.Append("<tbody>")
         If objData.Count > 0 Then
             dataTotal = objData.Count
-            pageTotal = Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(dataTotal / percentDisplayPerPage)))
-            If pageSize > pageTotal Then
-                pageSize = CInt(pageTotal)
-                startdata = CInt((pageTotal - 1) * Convert.ToInt32(percentDisplayPerPage))
+            pageTotal = Math.Ceiling(dataTotal / rowsPerPage)
+            If pageNumber > pageTotal Then
+                pageNumber = CInt(pageTotal)
+                startdata = CInt((pageTotal - 1) * rowsPerPage)
             Else
-                startdata = CInt((pageSize - 1) * Convert.ToInt32(percentDisplayPerPage))
+                startdata = (pageNumber - 1) * rowsPerPage
             End If
 
-            If pageSize = pageTotal Then
-                enddata = ((dataTotal - 1))
+            If pageNumber = pageTotal Then
+                enddata = dataTotal - 1
             Else
-                enddata = CInt(startdata + (Convert.ToInt32(percentDisplayPerPage) - 1))
+                enddata = startdata + rowsPerPage - 1
             End If
 
             For i = startdata To enddata
@@ -525,7 +509,7 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
         Htmlstr.Append("<span>  Page</span>")
         Htmlstr.Append("<select name=""ddlDisplay"" id=""ddlDisplay"" style=""width:50px;"" onchange=""submit()"">")
         For j = 1 To pageTotal
-            If j = pageSize Then
+            If j = pageNumber Then
                 Htmlstr.Append("<option value=""" & j & """ selected=""selected"">" & j & "</option>")
             Else
                 Htmlstr.Append("<option value=""" & j & """>" & j & "</option>")
@@ -541,35 +525,27 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
         responseText.InnerHtml = Htmlstr.ToString
     End Sub
     Public Sub ShowReport(ByVal objData As List(Of SearchDocumentBatchResult_Data), ByVal ForPrintTranfer As Boolean)
-        Dim pageSize As Integer
-        Dim percentDisplayPerPage As Double
+        Dim pageNumber As Integer
+        Dim rowsPerPage As Integer
         Dim strParam As String = ""
         Dim i As Integer
         Dim j As Integer
-
-        Dim strParamPage As String = ""
 
         Dim pageTotal As Double = 0
         Dim dataTotal As Double = 0
         Dim startdata As Integer = 0
         Dim enddata As Integer = 0
 
-        If Request.QueryString("page") = Nothing Then
-            strParamPage = "&selStartDay=" & RdoDocs_DdlDay.SelectedValue & "&selStartMonth=" & RdoDocs_DdlMonth.SelectedValue & "&selStartYear=" & RdoDocs_DdlYear.SelectedValue & "&selEndDay=" & RdoDoce_DdlDay.SelectedValue & "&selEndMonth=" & RdoDoce_DdlMonth.SelectedValue & "&selEndYear=" & RdoDoce_DdlYear.SelectedValue & "&selShopID=" & ddlInv.SelectedValue & "&selDocumentStatus=" & ddlDocumentStatus.SelectedValue
-        Else
-            strParamPage = "&selStartDay=" & Request.QueryString("selStartDay") & "&selStartMonth=" & Request.QueryString("selStartMonth") & "&selStartYear=" & Request.QueryString("selStartYear") & "&selEndDay=" & Request.QueryString("selEndDay") & "&selEndMonth=" & Request.QueryString("selEndMonth") & "&selEndYear=" & Request.QueryString("selEndYear") & "&selShopID=" & Request.QueryString("selShopID") & "&selDocumentStatus=" & Request.QueryString("selDocumentStatus")
-        End If
-
         If Request.Form("ddlDisplay") Is Nothing Then
-            pageSize = 1
+            pageNumber = 1
             'using for page next or previous
         ElseIf IsNumeric(Request.Form("ddlDisplay")) Then
-            pageSize = CInt(Request.Form("ddlDisplay"))
+            pageNumber = CInt(Request.Form("ddlDisplay"))
         ElseIf IsNumeric(Request.QueryString("ddlDisplay")) Then
-            pageSize = CInt(Request.QueryString("ddlDisplay"))
+            pageNumber = CInt(Request.QueryString("ddlDisplay"))
         End If
 
-        percentDisplayPerPage = 500
+        rowsPerPage = 500
         dataTotal = 0
         pageTotal = 0
 
@@ -598,18 +574,18 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
         Htmlstr.Append("<tbody>")
         If objData.Count > 0 Then
             dataTotal = objData.Count
-            pageTotal = Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(dataTotal / percentDisplayPerPage)))
-            If pageSize > pageTotal Then
-                pageSize = CInt(pageTotal)
-                startdata = CInt((pageTotal - 1) * Convert.ToInt32(percentDisplayPerPage))
+            pageTotal = Math.Ceiling(dataTotal / rowsPerPage)
+            If pageNumber > pageTotal Then
+                pageNumber = CInt(pageTotal)
+                startdata = CInt((pageTotal - 1) * rowsPerPage)
             Else
-                startdata = CInt((pageSize - 1) * Convert.ToInt32(percentDisplayPerPage))
+                startdata = (pageNumber - 1) * rowsPerPage
             End If
 
-            If pageSize = pageTotal Then
-                enddata = ((dataTotal - 1))
+            If pageNumber = pageTotal Then
+                enddata = dataTotal - 1
             Else
-                enddata = CInt(startdata + (Convert.ToInt32(percentDisplayPerPage) - 1))
+                enddata = startdata + rowsPerPage - 1
             End If
 
             For i = startdata To enddata
@@ -649,7 +625,7 @@ Partial Class Inventory_SearchRequestDocumentForAddInBatch
         Htmlstr.Append("<span>  Page</span>")
         Htmlstr.Append("<select name=""ddlDisplay"" id=""ddlDisplay"" style=""width:50px;"" onchange=""submit()"">")
         For j = 1 To pageTotal
-            If j = pageSize Then
+            If j = pageNumber Then
                 Htmlstr.Append("<option value=""" & j & """ selected=""selected"">" & j & "</option>")
             Else
                 Htmlstr.Append("<option value=""" & j & """>" & j & "</option>")
